@@ -978,6 +978,14 @@ Public Class swButtonSave
     ' ''new save events
     Public Event SaveForm As SaveFormEvents.ISaveForm.SaveFormEventHandler Implements SaveFormEvents.ISaveForm.SaveForm
 
+    ''' <summary>
+    ''' A click raises SaveForm after the usual Click.
+    ''' </summary>
+    Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
+        MyBase.OnClick(e)
+        RaiseEvent SaveForm()
+    End Sub
+
 
 End Class 'save button
 

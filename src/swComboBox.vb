@@ -222,8 +222,9 @@ Public Class swComboBox
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
 
-        ' 0 means no lookup table, and the list is then left as it is.
-        If intComboBoxId <> 0 Then
+        ' 0 means no lookup table, and the list is then left as it is. Mono paints a ComboBox
+        ' over and over, so the list is loaded only while it is still empty.
+        If intComboBoxId <> 0 And list.Columns.Count = 0 Then
             LoadComboBox()
 
         End If

@@ -1368,7 +1368,7 @@ Public Class swTextBox
     Public Shared Sub cancelrequiredFieldsCheck(ByVal pForm As Form)
         For i As Integer = 0 To pForm.Controls.Count - 1
 
-            If pForm.Controls(i).GetType.ToString = "swTextBox.ValidText" Then
+            If TypeOf pForm.Controls(i) Is swTextBox Then
                 CType(pForm.Controls(i), swTextBox).isRequired = 1
                 CType(pForm.Controls(i), swTextBox).erpShowError.SetError(CType(pForm.Controls(i), swTextBox), "")
                 CType(pForm.Controls(i), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i), swTextBox), "")
@@ -1376,7 +1376,7 @@ Public Class swTextBox
 
             For ii As Integer = 0 To pForm.Controls(i).Controls.Count - 1
 
-                If pForm.Controls(i).Controls(ii).GetType.ToString = "swTextBox.ValidText" Then
+                If TypeOf pForm.Controls(i).Controls(ii) Is swTextBox Then
                     CType(pForm.Controls(i).Controls(ii), swTextBox).isRequired = 1
                     CType(pForm.Controls(i).Controls(ii), swTextBox).erpShowError.SetError(CType(pForm.Controls(i).Controls(ii), swTextBox), "")
                     CType(pForm.Controls(i).Controls(ii), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i).Controls(ii), swTextBox), "")
@@ -1384,7 +1384,7 @@ Public Class swTextBox
 
                 For iii As Integer = 0 To pForm.Controls(i).Controls(ii).Controls.Count - 1
 
-                    If pForm.Controls(i).Controls(ii).Controls(iii).GetType.ToString = "swTextBox.ValidText" Then
+                    If TypeOf pForm.Controls(i).Controls(ii).Controls(iii) Is swTextBox Then
                         CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).isRequired = 1
                         CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).erpShowError.SetError(CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox), "")
                         CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox), "")
@@ -1392,7 +1392,7 @@ Public Class swTextBox
 
                     For iv As Integer = 0 To pForm.Controls(i).Controls(ii).Controls(iii).Controls.Count - 1
 
-                        If pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv).GetType.ToString = "swTextBox.ValidText" Then
+                        If TypeOf pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv) Is swTextBox Then
                             CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).isRequired = 1
                             CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).erpShowError.SetError(CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox), "")
                             CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox), "")
@@ -1418,7 +1418,7 @@ Public Class swTextBox
 
         For i As Integer = 0 To pForm.Controls.Count - 1
 
-            If pForm.Controls(i).GetType.ToString = "swTextBox.ValidText" Then
+            If TypeOf pForm.Controls(i) Is swTextBox Then
 
                 If CType(pForm.Controls(i), swTextBox).Text = "" And CType(pForm.Controls(i), swTextBox).Z_Val_Required Then
                     CType(pForm.Controls(i), swTextBox).muestraRequired()
@@ -1441,7 +1441,7 @@ Public Class swTextBox
 
             For ii As Integer = 0 To pForm.Controls(i).Controls.Count - 1
 
-                If pForm.Controls(i).Controls(ii).GetType.ToString = "swTextBox.ValidText" Then
+                If TypeOf pForm.Controls(i).Controls(ii) Is swTextBox Then
 
                     If CType(pForm.Controls(i).Controls(ii), swTextBox).Text = "" And CType(pForm.Controls(i).Controls(ii), swTextBox).Z_Val_Required Then
                         CType(pForm.Controls(i).Controls(ii), swTextBox).muestraRequired()
@@ -1464,7 +1464,7 @@ Public Class swTextBox
 
                 For iii As Integer = 0 To pForm.Controls(i).Controls(ii).Controls.Count - 1
 
-                    If pForm.Controls(i).Controls(ii).Controls(iii).GetType.ToString = "swTextBox.ValidText" Then
+                    If TypeOf pForm.Controls(i).Controls(ii).Controls(iii) Is swTextBox Then
 
                         If CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).Text = "" And CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).Z_Val_Required Then
                             CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).muestraRequired()
@@ -1487,7 +1487,7 @@ Public Class swTextBox
 
                     For iv As Integer = 0 To pForm.Controls(i).Controls(ii).Controls(iii).Controls.Count - 1
 
-                        If pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv).GetType.ToString = "swTextBox.ValidText" Then
+                        If TypeOf pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv) Is swTextBox Then
 
                             If CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).Text = "" And CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).Z_Val_Required Then
                                 CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).muestraRequired()
@@ -1589,6 +1589,13 @@ Public Class swTextBox
 
 #End Region
 
+
+    ''' <summary>
+    ''' The box is on its form by the time its handle is made, before the form loads.
+    ''' </summary>
+    Private Sub eventHandleCreated_ValidText(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.HandleCreated
+        miForm = Me.FindForm()
+    End Sub
 
     ''' <summary>
     ''' Ends the suspension set by cancelrequiredFieldsCheck when the form loads.
