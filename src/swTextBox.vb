@@ -1172,9 +1172,6 @@ Public Class swTextBox
         Case ChrW(CInt(Keys.Back))
             keyType = "BackSP"
 
-        Case ChrW(CInt(Keys.Delete))
-            keyType = "BackSP"
-
         Case Else
             keyType = "Other"
     End Select
