@@ -224,7 +224,7 @@ Public Class swComboBox
 
         ' 0 means no lookup table, and the list is then left as it is. Mono paints a ComboBox
         ' over and over, so the list is loaded only while it is still empty.
-        If intComboBoxId <> 0 And list.Columns.Count = 0 Then
+        If intComboBoxId <> 0 And DataSource Is Nothing Then
             LoadComboBox()
 
         End If

@@ -172,7 +172,7 @@ Partial Public Class swLearningComboBox
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
-        If intComboBoxId <> Nothing And list.Columns.Count = 0 Then LoadComboBox()
+        If intComboBoxId <> Nothing And DataSource Is Nothing Then LoadComboBox()
     End Sub
 
     Private Sub swLearningComboBox_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DropDown
