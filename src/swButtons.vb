@@ -784,6 +784,11 @@ Public Class swDateTimePicker
 
     End Sub
 
+    ' Mono raises no ValueChanged when the user ticks the check box, so the rules run here too.
+    Private Sub swDateTimePicker_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
+        If Me.ShowCheckBox Then RunValueChanged()
+    End Sub
+
     ''' <summary>
     ''' Applies the display rules on request, without needing a real change of value.
     ''' </summary>
