@@ -28,4 +28,35 @@ Public Class ComboBoxTests
         Assert.Empty(failures)
         Assert.Equal({"(all)", "Red", "Blue"}, Shown(combo))
     End Sub
+
+    Private Shared Function Ids(ByVal combo As ComboBox) As Object()
+        Return CType(combo.DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(row) row(1)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub AnIdBelowOneLoadsTheStaticListWithIntegerIdsForNumber()
+        Dim numbers As New swComboBox With {.ZComboBoxId = -2, .ZDataType = "Number"}
+        Dim codes As New swComboBox With {.ZComboBoxId = 1}
+        Show(numbers, codes)
+        Assert.Equal({"Yes", "No"}, Shown(numbers))
+        Assert.Equal({CObj(1), CObj(0)}, Ids(numbers))
+        Assert.Equal({"", "Red", "Blue"}, Shown(codes))
+        Assert.Equal({CObj(""), "R", "B"}, Ids(codes))
+    End Sub
+
+    <Fact>
+    Public Sub AddedItemsGoBeforeTheLastRowAndCanBeRemovedOrCleared()
+        Dim combo As New swComboBox With {.ZComboBoxId = 1, .ZDataType = "Number"}
+        Show(combo)
+        combo.AddItem(7, "Green")
+        Assert.Equal({"", "Red", "Green", "Blue"}, Shown(combo))
+        Assert.Equal({CObj(-1), 1, 7, 2}, Ids(combo))
+        combo.AddItemString("8", "Red")
+        combo.RemoveStaticItem("Red")
+        Assert.Equal({"", "Green", "Blue"}, Shown(combo))
+        combo.LoadComboBoxClearAllFirst()
+        Assert.Equal({"", "Red", "Blue"}, Shown(combo))
+        combo.ClearCombobox()
+        Assert.Empty(Shown(combo))
+    End Sub
 End Class

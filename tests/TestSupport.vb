@@ -50,6 +50,7 @@ Public MustInherit Class ControlTest
         Next
         Forms.Add(form)
         form.Show()
+        form.Refresh()
         Application.DoEvents()
         Return form
     End Function
