@@ -22,6 +22,7 @@ Public Class swComboBox
     Public sDisplayAllText As String
     Public OriginalValue As String = ""
     Private list As New DataTable()
+    Private bPainted As Boolean
 
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)> _
     Public Property ZColumnName() As String
@@ -223,10 +224,10 @@ Public Class swComboBox
         MyBase.OnPaint(e)
 
         ' 0 means no lookup table, and the list is then left as it is. Mono paints a ComboBox
-        ' over and over, so the list is loaded only while it is still empty.
-        If intComboBoxId <> 0 And DataSource Is Nothing Then
-            LoadComboBox()
-
+        ' over and over, so it loads itself on the first paint only, unless already loaded.
+        If intComboBoxId <> 0 And Not bPainted Then
+            If list.Columns.Count = 0 Then LoadComboBox()
+            bPainted = True
         End If
 
     End Sub

@@ -11,6 +11,7 @@ Partial Public Class swLearningComboBox
     Public OriginalValue As String = ""
     Public intDynamicId As Integer = -1
     Private bDroppedOnce As Boolean
+    Private bPainted As Boolean
 
     Private list As New DataTable
     Public PopulateFrom As Integer
@@ -172,7 +173,12 @@ Partial Public Class swLearningComboBox
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
-        If intComboBoxId <> Nothing And DataSource Is Nothing Then LoadComboBox()
+        ' Mono paints a ComboBox over and over, so it loads itself on the first paint only, unless
+        ' already loaded.
+        If intComboBoxId <> Nothing And Not bPainted Then
+            If list.Columns.Count = 0 Then LoadComboBox()
+            bPainted = True
+        End If
     End Sub
 
     Private Sub swLearningComboBox_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DropDown
