@@ -90,6 +90,7 @@ Public Class HostPartsTests
         button.PerformClick()
         Directory.Delete(folder, True)
         Assert.Equal(picture, field.Text)
+        Assert.StartsWith("Image Files", ChosenFilter)
     End Sub
 
     <Fact>

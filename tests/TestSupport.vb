@@ -78,10 +78,13 @@ Public MustInherit Class ControlTest
 
     ''' <summary>
     ''' Chooses the path in Mono's open file dialog: the path goes into its empty "File name" box,
-    ''' then Open is clicked.
+    ''' then Open is clicked. ChosenFilter keeps the filter that the dialog showed.
     ''' </summary>
+    Protected ChosenFilter As String
+
     Protected Sub ChooseInFileDialog(ByVal path As String)
         WhenDialogOpens(Of Form)(Sub(dialog)
+                                     ChosenFilter = Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.Text.Contains("(*.")).Text
                                      Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Text = "").Text = path
                                      Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
                                  End Sub)
