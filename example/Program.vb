@@ -24,8 +24,6 @@ Module Program
         Dim phone As New swTextBox With {.Z_Val_MaskEdit = "(###) ###-####", .Location = New Point(12, 42)}
         phone.DataBindings.Add("Text", patient, "Phone")
         Dim colour As New swComboBox With {.ZComboBoxId = 1, .Location = New Point(12, 72)}
-        colour.LoadComboBox()
-        colour.DataBindings.Add("SelectedValue", patient, "Colour")
         Dim smoker As New swCheckBox With {.Text = "Smoker", .ZSaveValue = "Y", .ZCheckedColor = 1, .Location = New Point(12, 102)}
         smoker.DataBindings.Add("ZDatabaseValue", patient, "Smoker")
         Dim female As New swRadioButton With {.Text = "Female", .ZSaveValue = "F", .ZCheckedColor = 1, .Location = New Point(12, 132)}
@@ -39,6 +37,11 @@ Module Program
         AddHandler visitBinding.Format, AddressOf visit.DTFormatter
         AddHandler visitBinding.Parse, AddressOf visit.DTParser
         visit.DataBindings.Add(visitBinding)
+        ' Once the form has loaded, the picker's display rules run on their own.
+        AddHandler form.Shown, Sub()
+                                   visit.bInitializing = False
+                                   visit.RunValueChanged()
+                               End Sub
         Dim save As New swButtonSave With {.Location = New Point(12, 200)}
         AddHandler save.SaveForm, Sub()
                                       If swTextBox.requiredFieldsCheck(form) Then
@@ -49,6 +52,9 @@ Module Program
                                   End Sub
 
         form.Controls.AddRange({name1, phone, colour, smoker, female, male, visit, save})
+        ' The colour list is loaded before its value is bound, so that the row's code is found.
+        colour.LoadComboBox()
+        colour.DataBindings.Add("SelectedValue", patient, "Colour")
         Application.Run(form)
     End Sub
 

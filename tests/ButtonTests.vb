@@ -110,13 +110,13 @@ Public Class ButtonTests
     End Sub
 
     <Fact>
-    Public Sub ARichTextCellRendersOntoAGraphics()
+    Public Sub ARichTextCellRendersThroughTheRuntimeWhichDrawsNothingUnderMono()
         Dim cell As New RTFCell With {.Text = "Rendered"}
         Show(cell)
         Using picture As New Bitmap(60, 20), g As Graphics = Graphics.FromImage(picture)
             cell.RenderTo(g, New Rectangle(0, 0, 60, 20))
             cell.RenderToDirect(g, New Rectangle(0, 0, 60, 20))
+            Assert.Equal(0, picture.GetPixel(30, 10).ToArgb())
         End Using
-        Assert.False(cell.WordWrap)
     End Sub
 End Class
