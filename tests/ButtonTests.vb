@@ -67,9 +67,6 @@ Public Class ButtonTests
 
     <Fact>
     Public Sub AMultiSelectFileOpenRaisesTheChosenNamesAndFillsItsBoundField()
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
-        Dim notes As String = Path.Combine(folder, "notes.txt")
-        File.WriteAllText(notes, "")
         Dim table As New DataTable
         table.Columns.Add("Attachment", GetType(String))
         table.Rows.Add("old")
@@ -79,9 +76,8 @@ Public Class ButtonTests
         Dim chosen As String() = Nothing
         AddHandler button.UpdateAfterFilesSelected, Sub(names) chosen = names
         Show(field, button)
-        ChooseInFileDialog(notes)
+        Dim notes As String = ChooseInFileDialog("notes.txt")
         button.PerformClick()
-        Directory.Delete(folder, True)
         Assert.Equal("Files(*.*)", ChosenFilter)
         Assert.Equal({notes}, chosen)
         Assert.Equal({notes, notes}, {field.Text, button.SFile})

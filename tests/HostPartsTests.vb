@@ -80,15 +80,11 @@ Public Class HostPartsTests
 
     <Fact>
     Public Sub AFileOpenButtonWritesTheChosenFileIntoItsField()
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
-        Dim picture As String = Path.Combine(folder, "photo.BMP")
-        File.WriteAllText(picture, "")
         Dim field As New TextBox
         Dim button As New swFileOpen With {.MyFieldToUpdate = field, .Top = 40}
         Show(field, button)
-        ChooseInFileDialog(picture)
+        Dim picture As String = ChooseInFileDialog("photo.BMP")
         button.PerformClick()
-        Directory.Delete(folder, True)
         Assert.Equal(picture, field.Text)
         Assert.StartsWith("Image Files", ChosenFilter)
     End Sub

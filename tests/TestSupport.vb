@@ -11,6 +11,7 @@ Public MustInherit Class ControlTest
     Implements IDisposable
 
     Protected ReadOnly Forms As New List(Of Form)
+    Private ReadOnly Folders As New List(Of String)
 
     Protected Sub New()
         gRunAsKiosk = False : gEnableSpellchecking = False : gDisplayPhrasesOnDoubleClick = False
@@ -77,18 +78,24 @@ Public MustInherit Class ControlTest
     End Sub
 
     ''' <summary>
-    ''' Chooses the path in Mono's open file dialog: the path goes into its empty "File name" box,
-    ''' then Open is clicked. ChosenFilter keeps the filter that the dialog showed.
+    ''' Makes an empty file of that name in a new temporary folder and returns its path. When Mono's
+    ''' open file dialog shows, the path goes into its empty "File name" box, then Open is clicked.
+    ''' ChosenFilter keeps the filter that the dialog showed.
     ''' </summary>
     Protected ChosenFilter As String
 
-    Protected Sub ChooseInFileDialog(ByVal path As String)
+    Protected Function ChooseInFileDialog(ByVal fileName As String) As String
+        Dim folder As String = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
+        Folders.Add(folder)
+        Dim path As String = IO.Path.Combine(folder, fileName)
+        File.WriteAllText(path, "")
         WhenDialogOpens(Of Form)(Sub(dialog)
                                      ChosenFilter = Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.Text.Contains("(*.")).Text
                                      Descendants(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Text = "").Text = path
                                      Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
                                  End Sub)
-    End Sub
+        Return path
+    End Function
 
     Protected Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
@@ -99,5 +106,6 @@ Public MustInherit Class ControlTest
             form.Close()
             form.Dispose()
         Next
+        Folders.ForEach(Sub(folder) Directory.Delete(folder, True))
     End Sub
 End Class
