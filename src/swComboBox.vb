@@ -119,7 +119,7 @@ Public Class swComboBox
 
         l = 0
         ' An id below 1 selects the static table at the negated index. For example, -3 reads
-        ' ComboBoxStaticValues(3), and the field holds 3 afterwards.
+        ' ComboBoxStaticValues(3), and the field holds -3 again afterwards.
         If intComboBoxId < 1 Then
             intComboBoxId = (intComboBoxId * (-1))
             While (l <= swGlobals.ComboBoxStaticValues(intComboBoxId).Description.GetUpperBound(0))
@@ -132,6 +132,7 @@ Public Class swComboBox
                 End If
                 l += 1
             End While
+            intComboBoxId = (intComboBoxId * (-1))
         Else
 
 

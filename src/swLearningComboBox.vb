@@ -93,7 +93,7 @@ Partial Public Class swLearningComboBox
 
         n = 0
         ' An id below 1 selects the static table. The sign is flipped to get its index, so -3
-        ' reads ComboBoxStaticValues(3). The field keeps the flipped value afterwards.
+        ' reads ComboBoxStaticValues(3), and flipped back once the list is read.
         If intComboBoxId < 1 Then
 
             intComboBoxId = intComboBoxId * -1
@@ -107,6 +107,7 @@ Partial Public Class swLearningComboBox
                 End If
                 n += 1
             End While
+            intComboBoxId = intComboBoxId * -1
 
         Else
             While n <= ComboBoxValues(intComboBoxId).Description.GetUpperBound(0)

@@ -34,11 +34,17 @@ Public Class ComboBoxTests
     End Function
 
     <Fact>
-    Public Sub AnIdBelowOneLoadsTheStaticListWithIntegerIdsForNumber()
+    Public Sub AnIdBelowOneLoadsTheStaticListOnEveryLoadWithIntegerIdsForNumber()
         Dim numbers As New swComboBox With {.ZComboBoxId = -2, .ZDataType = "Number"}
         Dim codes As New swComboBox With {.ZComboBoxId = 1}
-        Show(numbers, codes)
+        Dim learning As New swLearningComboBox With {.intComboBoxId = -2}
+        Show(numbers, codes, learning)
+        numbers.LoadComboBoxClearAllFirst()
+        learning.ClearCombobox()
+        learning.LoadComboBox()
+        Assert.Equal({-2, -2}, {numbers.ZComboBoxId, learning.intComboBoxId})
         Assert.Equal({"Yes", "No"}, Shown(numbers))
+        Assert.Equal({"Yes", "No"}, Shown(learning))
         Assert.Equal({CObj(1), CObj(0)}, Ids(numbers))
         Assert.Equal({"", "Red", "Blue"}, Shown(codes))
         Assert.Equal({CObj(""), "R", "B"}, Ids(codes))
