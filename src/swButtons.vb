@@ -694,7 +694,7 @@ Public Class swDateTimePicker
         Else
 
             ' A bound real date ends checked; a bound 1/1/1800 ends unchecked, the same as DBNull.
-            If Me.Value = "1/1/1800" Then
+            If e.Value = "1/1/1800" Then
                 Me.Checked = False
                 Me.Checked = True
 

@@ -113,10 +113,11 @@ Public Class ChoiceTests
     End Sub
 
     <Fact>
-    Public Sub ADatePickerShowsNoValueForDbNullAndSavesDbNullUntilChecked()
+    Public Sub ADatePickerShowsNoValueForDbNullSavesDbNullUntilCheckedAndChecksARowWithADate()
         Dim table As New DataTable
         table.Columns.Add("Visit", GetType(Date))
         table.Rows.Add(DBNull.Value)
+        table.Rows.Add(#3/14/2021#)
         Dim picker As New swDateTimePicker With {.ShowCheckBox = True}
         Dim visit As New Binding("Value", table, "Visit", True)
         AddHandler visit.Format, AddressOf picker.DTFormatter
@@ -128,6 +129,12 @@ Public Class ChoiceTests
         Assert.Equal({DateTimePickerFormat.Custom.ToString(), "No Value"}, {picker.Format.ToString(), picker.CustomFormat})
         visit.WriteValue()
         Assert.Equal(DBNull.Value, table.Rows(0)(0))
+        visit.BindingManagerBase.Position = 1
+        Assert.True(picker.Checked)
+        Assert.Equal({DateTimePickerFormat.Long, #3/14/2021#}, {CObj(picker.Format), picker.Value.Date})
+        visit.WriteValue()
+        Assert.Equal(#3/14/2021#, table.Rows(1)(0))
+        visit.BindingManagerBase.Position = 0
         ClickTheCheckBox(picker)
         Assert.Equal(DateTimePickerFormat.Long, picker.Format)
         Assert.Equal(Date.Today, picker.Value.Date)
