@@ -70,6 +70,7 @@ Public Class swFileOpen
                 ' This comes after Text is assigned, so the bindings are cycled with the new
                 ' path already in the field.
                 For Each b In Me.MyFieldToUpdate.DataBindings
+                    b.WriteValue()
                     b.BindingManagerBase.SuspendBinding()
                     b.BindingManagerBase.ResumeBinding()
                 Next
@@ -77,12 +78,13 @@ Public Class swFileOpen
         Else
             If Me.ofd.ShowDialog = DialogResult.OK Then
                 Me.MyFieldToUpdate.Text = swGlobals.GetUNCPath(Me.ofd.FileName)
-                ' Keeps only the part after the last backslash. "C:\Pics\a.jpg" gives "a.jpg".
-                ' With no backslash, LastIndexOf returns -1 and nothing is removed. With
+                ' Keeps only the part after the last "\" or "/". "C:\Pics\a.jpg" gives "a.jpg".
+                ' With neither, LastIndexOfAny returns -1 and nothing is removed. With
                 ' multiselect, this is the first chosen file only.
-                Me._sFile = Me.ofd.FileName.Remove(0, Me.ofd.FileName.LastIndexOf("\") + 1)
+                Me._sFile = Me.ofd.FileName.Remove(0, Me.ofd.FileName.LastIndexOfAny({"\"c, "/"c}) + 1)
                 Dim b As System.Windows.Forms.Binding
                 For Each b In Me.MyFieldToUpdate.DataBindings
+                    b.WriteValue()
                     b.BindingManagerBase.SuspendBinding()
                     b.BindingManagerBase.ResumeBinding()
                 Next

@@ -80,12 +80,16 @@ Public Class ButtonTests
         button.PerformClick()
         Assert.Equal("Files(*.*)", ChosenFilter)
         Assert.Equal({notes}, chosen)
-        Assert.Equal({notes, notes}, {field.Text, button.SFile})
+        Assert.Equal({notes, notes, "notes.txt"}, {field.Text, table.Rows(0)("Attachment"), button.SFile})
     End Sub
 
     <Fact>
     Public Sub AFolderOnlyFileOpenWritesTheChosenFolder()
+        Dim table As New DataTable
+        table.Columns.Add("Folder", GetType(String))
+        table.Rows.Add("old")
         Dim field As New TextBox
+        field.DataBindings.Add("Text", table, "Folder")
         Dim button As New swFileOpen With {.MyFieldToUpdate = field, .ZFolderOnly = True, .Top = 40}
         Show(field, button)
         WhenDialogOpens(Of Form)(Sub(dialog)
@@ -94,7 +98,8 @@ Public Class ButtonTests
                                      Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
                                  End Sub)
         button.PerformClick()
-        Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), field.Text)
+        Dim personal As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+        Assert.Equal({personal, personal}, {field.Text, table.Rows(0)("Folder")})
     End Sub
 
     <Fact>
