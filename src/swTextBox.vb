@@ -126,6 +126,8 @@ Public Class swTextBox
         InitializeComponent()
 
         Me.ContextMenuStrip = MyContextMenu
+        ' Set, even to Nothing, so Mono shows no TextBox menu of its own before this one.
+        Me.ContextMenu = Nothing
         If intScreenPartId <> 0 Then Me.BackColor = Color.PapayaWhip
         ' The regional globals choose the main dictionary file from the application folder.
         ' Otherwise the spell checker keeps its default.
@@ -876,9 +878,9 @@ Public Class swTextBox
 
                         ' SelectionStart is already past the inserted character, so minus one is
                         ' the index of the typed character. It is clamped to 0 when the caret is
-                        ' at the start.
+                        ' at the start, except after a deletion, whose '_' then goes in at index 0.
                         Dim currentSelection As Integer = Me.SelectionStart - 1
-                        If currentSelection < 0 Then
+                        If currentSelection < 0 And keyType <> "BackSP" Then
                             currentSelection = 0
                         End If
 
@@ -1363,7 +1365,7 @@ Public Class swTextBox
     ''' The required check stays suspended until form Load resets isRequired.
     ''' </summary>
     Public Shared Sub cancelrequiredFieldsCheck(ByVal pForm As Form)
-        For i As Integer = 0 To pForm.Controls.Count - 1
+        For i As Integer = pForm.Controls.Count - 1 To 0 Step -1
 
             If TypeOf pForm.Controls(i) Is swTextBox Then
                 CType(pForm.Controls(i), swTextBox).isRequired = 1
@@ -1371,7 +1373,7 @@ Public Class swTextBox
                 CType(pForm.Controls(i), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i), swTextBox), "")
             End If
 
-            For ii As Integer = 0 To pForm.Controls(i).Controls.Count - 1
+            For ii As Integer = pForm.Controls(i).Controls.Count - 1 To 0 Step -1
 
                 If TypeOf pForm.Controls(i).Controls(ii) Is swTextBox Then
                     CType(pForm.Controls(i).Controls(ii), swTextBox).isRequired = 1
@@ -1379,7 +1381,7 @@ Public Class swTextBox
                     CType(pForm.Controls(i).Controls(ii), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i).Controls(ii), swTextBox), "")
                 End If
 
-                For iii As Integer = 0 To pForm.Controls(i).Controls(ii).Controls.Count - 1
+                For iii As Integer = pForm.Controls(i).Controls(ii).Controls.Count - 1 To 0 Step -1
 
                     If TypeOf pForm.Controls(i).Controls(ii).Controls(iii) Is swTextBox Then
                         CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).isRequired = 1
@@ -1387,7 +1389,7 @@ Public Class swTextBox
                         CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox).erpShowRequired.SetError(CType(pForm.Controls(i).Controls(ii).Controls(iii), swTextBox), "")
                     End If
 
-                    For iv As Integer = 0 To pForm.Controls(i).Controls(ii).Controls(iii).Controls.Count - 1
+                    For iv As Integer = pForm.Controls(i).Controls(ii).Controls(iii).Controls.Count - 1 To 0 Step -1
 
                         If TypeOf pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv) Is swTextBox Then
                             CType(pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv), swTextBox).isRequired = 1
@@ -1413,7 +1415,7 @@ Public Class swTextBox
 
         Dim smsError As Boolean = False
 
-        For i As Integer = 0 To pForm.Controls.Count - 1
+        For i As Integer = pForm.Controls.Count - 1 To 0 Step -1
 
             If TypeOf pForm.Controls(i) Is swTextBox Then
 
@@ -1436,7 +1438,7 @@ Public Class swTextBox
 
             End If
 
-            For ii As Integer = 0 To pForm.Controls(i).Controls.Count - 1
+            For ii As Integer = pForm.Controls(i).Controls.Count - 1 To 0 Step -1
 
                 If TypeOf pForm.Controls(i).Controls(ii) Is swTextBox Then
 
@@ -1459,7 +1461,7 @@ Public Class swTextBox
 
                 End If
 
-                For iii As Integer = 0 To pForm.Controls(i).Controls(ii).Controls.Count - 1
+                For iii As Integer = pForm.Controls(i).Controls(ii).Controls.Count - 1 To 0 Step -1
 
                     If TypeOf pForm.Controls(i).Controls(ii).Controls(iii) Is swTextBox Then
 
@@ -1482,7 +1484,7 @@ Public Class swTextBox
 
                     End If
 
-                    For iv As Integer = 0 To pForm.Controls(i).Controls(ii).Controls(iii).Controls.Count - 1
+                    For iv As Integer = pForm.Controls(i).Controls(ii).Controls(iii).Controls.Count - 1 To 0 Step -1
 
                         If TypeOf pForm.Controls(i).Controls(ii).Controls(iii).Controls(iv) Is swTextBox Then
 

@@ -64,7 +64,8 @@ Public Class TextBoxTests
     <Fact>
     Public Sub AMaskFillsItsSlotsAndBackspaceRebuildsIt()
         Dim box As New swTextBox With {.Z_Val_MaskEdit = "(###) A-a"}
-        Show(box)
+        Dim dated As New swTextBox With {.Z_Val_MaskEdit = "##/##/####", .Top = 40}
+        Show(box, dated)
         Assert.Equal("(___) _-_", box.Text)
         box.SelectionStart = 1
         Type(box, "5x67BCc")
@@ -77,6 +78,11 @@ Public Class TextBoxTests
         Assert.Equal("(___) _-_", box.Text)
         box.ValidText_obtieneValor("(123) X-y")
         Assert.Equal("(123) X-y", box.Text)
+        dated.ValidText_obtieneValor("17/04/2021")
+        dated.SelectionStart = 1
+        Backspace(dated)
+        Assert.Equal("_7/04/2021", dated.Text)
+        Assert.Equal(0, dated.SelectionStart)
     End Sub
 
     <Fact>
@@ -127,39 +133,54 @@ Public Class TextBoxTests
         Assert.True(Validates(masked))
     End Sub
 
+    ''' <summary>
+    ''' A form holding four empty required boxes, each one container deeper than the one before and
+    ''' placed ahead of the next container, as Mono's error icons then move that container on.
+    ''' </summary>
+    Private Function NestedRequiredBoxes(ByRef boxes As swTextBox()) As Form
+        boxes = Enumerable.Range(1, 4).Select(Function(n) New swTextBox With {.Z_Val_Required = True, .Z_Val_ShowErrorIcon = True, .Z_Val_FieldReference = CStr(n)}).ToArray()
+        Dim form As New Form
+        Forms.Add(form)
+        Dim parent As Control = form
+        For Each box As swTextBox In boxes
+            Dim inner As New Panel
+            parent.Controls.AddRange({box, inner})
+            parent = inner
+        Next
+        Return form
+    End Function
+
     <Fact>
-    Public Sub RequiredFieldsCheckMarksAnEmptyBoxThreeContainersDeep()
-        Dim box As New swTextBox With {.Z_Val_Required = True, .Z_Val_FieldReference = "Name"}
+    Public Sub RequiredFieldsCheckMarksEveryEmptyBoxFourLevelsDeep()
+        Dim boxes As swTextBox() = Nothing
+        For Each shown As Boolean In {False, True}
+            Dim form As Form = NestedRequiredBoxes(boxes)
+            If shown Then form.Show()
+            Assert.False(swTextBox.requiredFieldsCheck(form))
+            Assert.Equal({"Field 1 is Required!", "Field 2 is Required!", "Field 3 is Required!", "Field 4 is Required!"}, boxes.Select(Function(box) box.erpShowRequired.GetError(box)))
+            Array.ForEach(boxes, Sub(box) box.Text = "Ann")
+            Assert.True(swTextBox.requiredFieldsCheck(form))
+        Next
         Dim masked As New swTextBox With {.Z_Val_MaskEdit = "##", .Z_Val_Required = True}
-        Dim inner As New Panel
-        inner.Controls.AddRange({box, masked})
-        Dim group As New GroupBox
-        group.Controls.Add(inner)
-        Dim outer As New Panel With {.Dock = DockStyle.Fill}
-        outer.Controls.Add(group)
-        Dim form As Form = Show(outer)
-        masked.ValidText_obtieneValor("42")
-        Assert.False(swTextBox.requiredFieldsCheck(form))
-        Assert.Equal("Field Name is Required!", box.erpShowRequired.GetError(box))
-        box.Text = "Ann"
-        Assert.True(swTextBox.requiredFieldsCheck(form))
+        boxes(3).Parent.Controls.Add(masked)
         masked.ValidText_obtieneValor("4_")
-        Assert.False(swTextBox.requiredFieldsCheck(form))
+        Assert.False(swTextBox.requiredFieldsCheck(boxes(0).FindForm()))
+        masked.ValidText_obtieneValor("42")
+        Assert.True(swTextBox.requiredFieldsCheck(boxes(0).FindForm()))
     End Sub
 
     <Fact>
     Public Sub CancelRequiredFieldsCheckSuspendsTheCheckUntilTheFormLoads()
-        Dim box As New swTextBox With {.Z_Val_Required = True, .Z_Val_ShowErrorIcon = True}
-        Dim form As New Form
-        form.Controls.Add(box)
-        Forms.Add(form)
-        box.erpShowRequired.SetError(box, "Field  is required!")
+        Dim boxes As swTextBox() = Nothing
+        Dim form As Form = NestedRequiredBoxes(boxes)
+        boxes(2).erpShowRequired.SetError(boxes(2), "Field 3 is required!")
+        boxes(3).erpShowRequired.SetError(boxes(3), "Field 4 is required!")
         swTextBox.cancelrequiredFieldsCheck(form)
-        Assert.Equal("", box.erpShowRequired.GetError(box))
-        Assert.True(Validates(box))
+        Assert.Equal({"", "", "", ""}, boxes.Select(Function(box) box.erpShowRequired.GetError(box)))
+        Assert.All(boxes, Sub(box) Assert.True(Validates(box)))
         form.Show()
         Application.DoEvents()
-        Assert.False(Validates(box))
+        Assert.False(Validates(boxes(3)))
     End Sub
 
     <Fact>
