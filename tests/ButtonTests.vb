@@ -65,13 +65,22 @@ Public Class ButtonTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub AMultiSelectFileOpenRaisesTheChosenNamesAndFillsItsBoundField()
-        Dim table As New DataTable
-        table.Columns.Add("Attachment", GetType(String))
+    ''' <summary>
+    ''' A text box bound to the column of a new one-row table, the column holding "old".
+    ''' </summary>
+    Private Shared Function BoundField(ByVal column As String, ByRef table As DataTable) As TextBox
+        table = New DataTable
+        table.Columns.Add(column, GetType(String))
         table.Rows.Add("old")
         Dim field As New TextBox
-        field.DataBindings.Add("Text", table, "Attachment")
+        field.DataBindings.Add("Text", table, column)
+        Return field
+    End Function
+
+    <Fact>
+    Public Sub AMultiSelectFileOpenRaisesTheChosenNamesAndFillsItsBoundField()
+        Dim table As DataTable = Nothing
+        Dim field As TextBox = BoundField("Attachment", table)
         Dim button As New swFileOpen With {.MyFieldToUpdate = field, .AllFiles = True, .AllowMultiSelect = True, .Top = 40}
         Dim chosen As String() = Nothing
         AddHandler button.UpdateAfterFilesSelected, Sub(names) chosen = names
@@ -85,11 +94,8 @@ Public Class ButtonTests
 
     <Fact>
     Public Sub AFolderOnlyFileOpenWritesTheChosenFolder()
-        Dim table As New DataTable
-        table.Columns.Add("Folder", GetType(String))
-        table.Rows.Add("old")
-        Dim field As New TextBox
-        field.DataBindings.Add("Text", table, "Folder")
+        Dim table As DataTable = Nothing
+        Dim field As TextBox = BoundField("Folder", table)
         Dim button As New swFileOpen With {.MyFieldToUpdate = field, .ZFolderOnly = True, .Top = 40}
         Show(field, button)
         WhenDialogOpens(Of Form)(Sub(dialog)
