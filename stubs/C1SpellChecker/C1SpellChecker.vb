@@ -32,7 +32,7 @@ Namespace C1.Win.C1SpellChecker
     ''' <summary>
     ''' While a box is active, a right-click on it builds a menu that offers to add the word at the
     ''' caret to the user dictionary when neither dictionary holds it. The menu goes through
-    ''' ContextMenuCreated before it shows.
+    ''' ContextMenuCreated before it shows, and shows in place of the box's own ContextMenuStrip.
     ''' </summary>
     Public Class C1SpellChecker
         Public ReadOnly Property MainDictionary As New SpellDictionary
@@ -56,6 +56,10 @@ Namespace C1.Win.C1SpellChecker
                 menu.Items.Add("Add '" & word & "' to Dictionary", Nothing, Sub() AddWord(word))
             End If
             RaiseEvent ContextMenuCreated(Me, New ContextMenuEventArgs(menu))
+            ' The box's own ContextMenuStrip stays away while this menu shows, so it doesn't open too.
+            Dim boxMenu As ContextMenuStrip = box.ContextMenuStrip
+            box.ContextMenuStrip = Nothing
+            AddHandler menu.Closed, Sub() box.ContextMenuStrip = boxMenu
             menu.Show(box, e.Location)
         End Sub
 
