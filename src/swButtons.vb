@@ -320,13 +320,16 @@ Public Class swRadioButton
                     Catch ex As Exception
 
                         'bm way
+                        ' Where this fails too (no such table, no row or no such column), nothing
+                        ' is written, as in ClearValueFromDataset.
+                        Try
+                            Dim cm As BindingManagerBase = Me.BindingContext(myDataset, ZTableName)
+                            Dim MyRow As DataRow = CType(cm.Current, DataRowView).Row
 
-                        Dim cm As BindingManagerBase = Me.BindingContext(myDataset, ZTableName)
-                        Dim MyRow As DataRow = CType(cm.Current, DataRowView).Row
-
-                        MyRow(ZColumnName) = ZSaveValue
-                        MyRow.EndEdit()
-
+                            MyRow(ZColumnName) = ZSaveValue
+                            MyRow.EndEdit()
+                        Catch
+                        End Try
 
                     End Try
                 End If
@@ -416,8 +419,8 @@ Public Class swRadioButton
 
         'change the language of this control to campuses selected language
 
-        'save the current text so we can reload if need be
-        strSaveValue = Me.Text
+        'save the current text so we can reload if need be, unless a save value is already set
+        If strSaveValue = "" Then strSaveValue = Me.Text
 
         Dim ptranslation As String = swglobals.GetControlLanguageTranslation(languageId, intControlId)
 

@@ -141,9 +141,9 @@ Public Class swCheckBox
 
     End Sub
     Public Sub LanguageTranslation(ByVal languageId As Integer)
-        ' Captures the caption before it is replaced, so the save value is the untranslated
-        ' text. A second call would capture the translated one instead.
-        strSaveValue = MyBase.Text
+        ' Without a save value set, the caption is captured before it is replaced, so the save
+        ' value is the untranslated text. A set save value, or one captured before, is kept.
+        If strSaveValue = "" Then strSaveValue = MyBase.Text
         Try
 
 

@@ -54,10 +54,11 @@ Public Class swTextBox
 
     Dim EMAIL As String = "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$"
     ''' <summary>
-    ''' IP, DATEC and ZIP have no ^ or $, so they match anywhere inside the text. The trailing (?x)
-    ''' turns on IgnorePatternWhitespace, so the final space in IP is not matched.
+    ''' IP is anchored at both ends, so each of its four numbers is 0 to 255. DATEC and ZIP have no ^
+    ''' or $, so they match anywhere inside the text. The trailing (?x) turns on
+    ''' IgnorePatternWhitespace, so the final space in IP is not matched.
     ''' </summary>
-    Dim IP As String = "(?<First>[01]?\d\d?|2[0-4]\d|25[0-5])\." & "(?<Second>[01]?\d\d?|2[0-4]\d|25[0-5])\." & "(?<Third>[01]?\d\d?|2[0-4]\d|25[0-5])\." & "(?<Fourth>[01]?\d\d?|2[0-4]\d|25[0-5])(?x) "
+    Dim IP As String = "^(?<First>[01]?\d\d?|2[0-4]\d|25[0-5])\." & "(?<Second>[01]?\d\d?|2[0-4]\d|25[0-5])\." & "(?<Third>[01]?\d\d?|2[0-4]\d|25[0-5])\." & "(?<Fourth>[01]?\d\d?|2[0-4]\d|25[0-5])$(?x) "
     Dim URL As String = "^(?<proto>\w+)://[^/]+?(?<port>:\d+)?/"
     ''' <summary>
     ''' Only the digit counts are checked, not the ranges of month and day.
@@ -1179,7 +1180,7 @@ Public Class swTextBox
     End Select
 
     If m_ValidationMode = ValidationModes.MaskEdit Then
-        If Me.Text = "" Then Me.Text = m_MaskEdit
+        If Me.Text = "" Then Me.Text = maskString
     End If
 
     End Sub
@@ -1189,14 +1190,15 @@ Public Class swTextBox
 #Region "eventKeyUp_validText "
 
     ''' <summary>
-    ''' Delete does not raise KeyPress, so it is caught here and in KeyDown. F9 opens phrases for
-    ''' screen-part boxes.
+    ''' Delete does not raise KeyPress, so KeyDown marks it. By KeyUp its change has been handled,
+    ''' so the mark is cleared and a later change by code is not taken for a deletion. F9 opens
+    ''' phrases for screen-part boxes.
     ''' </summary>
     Public Sub eventKeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
 
         'If the user presses the Delete key...
         If e.KeyCode = Keys.Delete Then
-            keyType = "BackSP"
+            keyType = "Nothing"
         End If
 
         'If the user presses the F9 key...
@@ -1242,6 +1244,8 @@ Public Class swTextBox
     Public Sub ValidText_obtieneValor(ByVal p_strValor As String)
 
         If m_ValidationMode = ValidationModes.MaskEdit Then
+            ' An empty value is shown as the blank mask, which is what an emptied box gets back.
+            If p_strValor = "" Then p_strValor = maskString
             Do While Not Me.Text = p_strValor
                 Me.Text = p_strValor
             Loop
@@ -1261,10 +1265,11 @@ Public Class swTextBox
             Select Case m_ValidationMode
                 Case ValidationModes.MaskEdit
                     ' validText is True when a '_' placeholder remains, so it marks the failing
-                    ' case. In this mode an empty text is not flagged.
+                    ' case. In this mode an empty text is not flagged, nor is a shorter bound value
+                    ' that holds no '_'.
                     Dim validText As Boolean = False
                     If Not Me.Text = "" Then
-                        For i As Integer = 0 To maskString.Length - 1
+                        For i As Integer = 0 To Me.Text.Length - 1
                             If Me.Text(i) = "_" Then
                                 validText = True
                                 Exit For

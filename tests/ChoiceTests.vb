@@ -44,7 +44,7 @@ Public Class ChoiceTests
         Sql("INSERT INTO control_translations (language_id, control_id, caption_text) VALUES (3, 9, 'Fumeur')")
         Sql("INSERT INTO control_translations (language_id, control_id, caption_text) VALUES (3, 10, 'Femme')")
         Dim box As New swCheckBox With {.Text = "Smoker", .ZControlId = 9}
-        Dim radio As New swRadioButton With {.Text = "Female", .ZControlId = 10}
+        Dim radio As New swRadioButton With {.Text = "Female", .ZControlId = 10, .ZSaveValue = "F"}
         Show(box, radio)
         For Each choice As Control In {box, radio}
             Raise(choice, "OnMouseEnter", EventArgs.Empty)
@@ -54,7 +54,9 @@ Public Class ChoiceTests
         Next
         box.LanguageTranslation(3)
         radio.LanguageTranslation(3)
-        Assert.Equal({"Fumeur", "Smoker", "Femme", "Female"}, {box.Text, box.ZSaveValue, radio.Text, radio.ZSaveValue})
+        Assert.Equal({"Fumeur", "Smoker", "Femme", "F"}, {box.Text, box.ZSaveValue, radio.Text, radio.ZSaveValue})
+        box.LanguageTranslation(3)
+        Assert.Equal("Smoker", box.ZSaveValue)
     End Sub
 
     Private Shared Function Patients() As DataSet
@@ -85,13 +87,17 @@ Public Class ChoiceTests
     End Sub
 
     <Fact>
-    Public Sub WithNoRowInTheViewTheRadioButtonWritesTheCurrentRow()
+    Public Sub WithNoRowInTheViewTheRadioButtonWritesTheCurrentRowAndWithNoTableNone()
         Dim data As DataSet = Patients()
         data.Tables(0).DefaultView.RowFilter = "Gender = 'none'"
         Dim male As New swRadioButton With {.myDataset = data, .ZTableName = "Patient", .ZColumnName = "Gender", .ZSaveValue = "M", .bInitialized = True}
         Dim form As Form = Show(male)
         form.BindingContext(data, "Patient").Position = 1
         male.Checked = True
+        Assert.Equal({DBNull.Value, CObj("M")}, data.Tables(0).Rows.Cast(Of DataRow)().Select(Function(row) row(0)))
+        Dim female As New swRadioButton With {.myDataset = data, .ZTableName = "Visit", .ZColumnName = "Gender", .ZSaveValue = "F", .bInitialized = True}
+        form.Controls.Add(female)
+        female.Checked = True
         Assert.Equal({DBNull.Value, CObj("M")}, data.Tables(0).Rows.Cast(Of DataRow)().Select(Function(row) row(0)))
     End Sub
 

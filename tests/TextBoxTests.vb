@@ -78,6 +78,16 @@ Public Class TextBoxTests
         Assert.Equal("(___) _-_", box.Text)
         box.ValidText_obtieneValor("(123) X-y")
         Assert.Equal("(123) X-y", box.Text)
+        box.SelectionStart = 1
+        Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Delete))
+        box.SelectionLength = 1
+        box.SelectedText = ""
+        Raise(box, "OnKeyUp", New KeyEventArgs(Keys.Delete))
+        Assert.Equal("(_23) X-y", box.Text)
+        box.Text = "(987) Q-r"
+        Assert.Equal("(987) Q-r", box.Text)
+        box.ValidText_obtieneValor("")
+        Assert.Equal("(___) _-_", box.Text)
         dated.ValidText_obtieneValor("17/04/2021")
         dated.SelectionStart = 1
         Backspace(dated)
@@ -130,6 +140,8 @@ Public Class TextBoxTests
         Assert.True(Validates(box))
         Assert.False(Validates(masked))
         masked.ValidText_obtieneValor("42")
+        Assert.True(Validates(masked))
+        masked.ValidText_obtieneValor("4")
         Assert.True(Validates(masked))
     End Sub
 
