@@ -55,7 +55,7 @@ Public Class swComboBox
 
         If intComboBoxId < 1 Then
             ' The sign is flipped in place. For example, -3 reads ComboBoxStaticValues(3), and the
-            ' field holds 3 afterwards.
+            ' field holds -3 again afterwards.
             intComboBoxId = intComboBoxId * -1
             While Counter <= ComboBoxStaticValues(intComboBoxId).Description.GetUpperBound(0)
                 list.Rows.Add(list.NewRow())
@@ -67,6 +67,7 @@ Public Class swComboBox
                 End If
                 Counter = Counter + 1
             End While
+            intComboBoxId = intComboBoxId * -1
         Else
             While Counter <= ComboBoxValues(intComboBoxId).Description.GetUpperBound(0)
                 list.Rows.Add(list.NewRow())
@@ -137,9 +138,11 @@ Public Class swComboBox
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         MyBase.OnPaint(e)
-        ' Zero means no lookup table is assigned, so nothing is loaded.
-        If Me.intComboBoxId <> 0 Then
-            Call LoadComboBox()
+        ' Zero means no lookup table is assigned, so nothing is loaded. A ComboBox can be painted
+        ' over and over, so it loads itself on the first paint only, unless already loaded.
+        If Me.intComboBoxId <> 0 And Not bPainted Then
+            If list.Columns.Count = 0 Then Call LoadComboBox()
+            bPainted = True
         End If
     End Sub
 
@@ -223,6 +226,7 @@ Public Class swComboBox
     Public OriginalValue As String = ""
 
     Dim list As New DataTable
+    Dim bPainted As Boolean
 
 
 End Class

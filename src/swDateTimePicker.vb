@@ -87,8 +87,8 @@ Public Class swDateTimePicker
                 Me.Checked = False
             End If
         Else
-            ' A stored value ends checked, unless the picker currently holds the marker date.
-            If Me.Value = CDate("1/1/1800") Then
+            ' A stored value ends checked, unless it is the marker date.
+            If e.Value = CDate("1/1/1800") Then
                 Me.Checked = False
                 Me.Checked = True
                 Me.Checked = False

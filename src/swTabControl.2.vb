@@ -78,6 +78,7 @@ Public Class swTabControl
 
 
         If (e.State And DrawItemState.Selected) <> 0 Then
+            myBrush.Dispose()
             myBrush = New SolidBrush(Color.LightSteelBlue)
         End If
 
@@ -94,6 +95,8 @@ Public Class swTabControl
         stringFormat.Dispose()
         myBrush.Dispose()
         txtBrush.Dispose()
+        CrookedRedBrush.Dispose()
+        imgBrush.Dispose()
 
     End Sub
 
@@ -104,9 +107,8 @@ Public Class swTabControl
         ReDim TabPageHasData(Me.TabPages.Count - 1)
         For Each myTabPage In Me.TabPages
             If PageHasValues(myTabPage) Then
-                ' Indexed by TabIndex, so each page's TabIndex must equal its tab position for the
-                ' highlight to land on the right tab.
-                TabPageHasData(myTabPage.TabIndex) = True
+                ' Indexed by the page's tab position, which DrawItem's e.Index gives.
+                TabPageHasData(Me.TabPages.IndexOf(myTabPage)) = True
             End If
         Next
         Me.Invalidate()

@@ -61,6 +61,7 @@ Public Class swTabControl
         End If
         ' The selected tab colour wins over the data colour.
         If (e.State And DrawItemState.Selected) <> 0 Then
+            gradbr.Dispose()
             gradbr = New SolidBrush(Color.LightSteelBlue)
         End If
         Dim theTitle As String
@@ -76,6 +77,8 @@ Public Class swTabControl
         sf.Dispose()
         gradbr.Dispose()
         fntbr.Dispose()
+        brgrad.Dispose()
+        brfont.Dispose()
     End Sub
     Public Sub CheckPagesForValues()
         ' ReDim clears every flag to False, so pages that no longer have data lose their tint.

@@ -682,7 +682,9 @@ Public Class swTextBox
                 Else                   'Control para el inicio del texto
                     If Not Me.Text = "" Then
                         Dim selectionPos As Integer = Me.SelectionStart - 1            'Var de control de cursor
-                        If selectionPos < 0 Then selectionPos = 0
+                        ' Clamped to 0 at the start, except after a deletion, whose "_" then goes
+                        ' in at index 0.
+                        If selectionPos < 0 And keyType <> "BackSP" Then selectionPos = 0
                         Select Case keyType
                             Case "BackSP"                                              ' Control de la barra de espaciadora
                                 Dim oldText As String = ""                             ' Variable local de control
@@ -968,23 +970,21 @@ Public Class swTextBox
         If thisChar = ChrW(Keys.Back) Then
             keyType = "BackSP"
         Else
-            If thisChar = ChrW(Keys.Delete) Then
-                keyType = "BackSP"
-            Else
-                keyType = "Other"
-            End If
+            keyType = "Other"
         End If
 
         If m_ValidationMode = ValidationModes.MaskEdit Then
             If Me.Text = "" Then
-                Me.Text = m_MaskEdit
+                Me.Text = maskString
             End If
         End If
     End Sub
 
     Public Sub eventKeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+        ' By KeyUp the change of a Delete that KeyDown marked has been handled, so the mark is
+        ' cleared and a later change by code is not taken for a deletion.
         If e.KeyCode = Keys.Delete Then
-            keyType = "BackSP"
+            keyType = "Nothing"
         End If
         ' F9 opens the phrase window only on fields with a nonzero screen part id, the same rule
         ' as the context menu.
@@ -996,8 +996,7 @@ Public Class swTextBox
     End Sub
 
     Public Sub eventKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        ' The Delete key raises KeyDown but no KeyPress, so it is classified here and again on
-        ' KeyUp.
+        ' The Delete key raises KeyDown but no KeyPress, so it is classified here.
         If e.KeyCode = Keys.Delete Then
             keyType = "BackSP"
         End If
@@ -1013,6 +1012,8 @@ Public Class swTextBox
 
     Public Sub ValidText_obtieneValor(ByVal p_strValor As String)
         If m_ValidationMode = ValidationModes.MaskEdit Then
+            ' An empty value is shown as the blank mask, which is what an emptied box gets back.
+            If p_strValor = "" Then p_strValor = maskString
             While Not Me.Text = p_strValor
                 Me.Text = p_strValor
             End While
@@ -1025,10 +1026,10 @@ Public Class swTextBox
             Select Case m_ValidationMode
                 Case ValidationModes.MaskEdit
                     Dim hasError As Boolean = False
-                    ' An unfilled mask still holds "_" slots, so one "_" within the mask length
-                    ' counts as missing input.
+                    ' An unfilled mask still holds "_" slots, so one "_" in the text counts as
+                    ' missing input. A shorter bound value with no "_" passes.
                     If Not Me.Text = "" Then
-                        For x As Integer = 0 To maskString.Length - 1
+                        For x As Integer = 0 To Me.Text.Length - 1
                             If Me.Text.Chars(x) = "_" Then
                                 hasError = True
                                 Exit For
@@ -1103,26 +1104,26 @@ Public Class swTextBox
     Public Shared Sub cancelrequiredFieldsCheck(ByVal pForm As Form)
         ' Visits the form's controls and three nested container levels; boxes nested deeper are
         ' not reached.
-        For x As Integer = 0 To pForm.Controls.Count - 1
-            If pForm.Controls.Item(x).GetType.ToString = "swTextBox.ValidText" Then
+        For x As Integer = pForm.Controls.Count - 1 To 0 Step -1
+            If TypeOf pForm.Controls.Item(x) Is swTextBox Then
                 CType(pForm.Controls.Item(x), swTextBox).isRequired = 1
                 CType(pForm.Controls.Item(x), swTextBox).erpShowError.SetError(CType(pForm.Controls.Item(x), swTextBox), "")
                 CType(pForm.Controls.Item(x), swTextBox).erpShowRequired.SetError(CType(pForm.Controls.Item(x), swTextBox), "")
             End If
-            For x1 As Integer = 0 To pForm.Controls.Item(x).Controls.Count - 1
-                If pForm.Controls.Item(x).Controls.Item(x1).GetType.ToString = "swTextBox.ValidText" Then
+            For x1 As Integer = pForm.Controls.Item(x).Controls.Count - 1 To 0 Step -1
+                If TypeOf pForm.Controls.Item(x).Controls.Item(x1) Is swTextBox Then
                     CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox).isRequired = 1
                     CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox).erpShowError.SetError(CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox), "")
                     CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox).erpShowRequired.SetError(CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox), "")
                 End If
-                For x2 As Integer = 0 To pForm.Controls.Item(x).Controls.Item(x1).Controls.Count - 1
-                    If pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).GetType.ToString = "swTextBox.ValidText" Then
+                For x2 As Integer = pForm.Controls.Item(x).Controls.Item(x1).Controls.Count - 1 To 0 Step -1
+                    If TypeOf pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2) Is swTextBox Then
                         CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox).isRequired = 1
                         CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox).erpShowError.SetError(CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox), "")
                         CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox).erpShowRequired.SetError(CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox), "")
                     End If
-                    For x3 As Integer = 0 To pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Count - 1    'Probar con tres niveles de controles dentro de otros
-                        If pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3).GetType.ToString = "swTextBox.ValidText" Then
+                    For x3 As Integer = pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Count - 1 To 0 Step -1    'Probar con tres niveles de controles dentro de otros
+                        If TypeOf pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3) Is swTextBox Then
                             CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox).isRequired = 1
                             CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox).erpShowError.SetError(CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox), "")
                             CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox).erpShowRequired.SetError(CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox), "")
@@ -1139,8 +1140,8 @@ Public Class swTextBox
     ''' </summary>
     Public Shared Function requiredFieldsCheck(ByVal pForm As Form) As Boolean
         Dim hasError As Boolean = False
-        For x As Integer = 0 To pForm.Controls.Count - 1
-            If pForm.Controls.Item(x).GetType.ToString = "swTextBox.ValidText" Then
+        For x As Integer = pForm.Controls.Count - 1 To 0 Step -1
+            If TypeOf pForm.Controls.Item(x) Is swTextBox Then
                 If CType(pForm.Controls.Item(x), swTextBox).Text = "" And CType(pForm.Controls.Item(x), swTextBox).Z_Val_Required Then
                     CType(pForm.Controls.Item(x), swTextBox).muestraRequired()
                     hasError = True
@@ -1159,8 +1160,8 @@ Public Class swTextBox
                     End If
                 End If
             End If
-            For x1 As Integer = 0 To pForm.Controls.Item(x).Controls.Count - 1
-                If pForm.Controls.Item(x).Controls.Item(x1).GetType.ToString = "swTextBox.ValidText" Then
+            For x1 As Integer = pForm.Controls.Item(x).Controls.Count - 1 To 0 Step -1
+                If TypeOf pForm.Controls.Item(x).Controls.Item(x1) Is swTextBox Then
                     If CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox).Text = "" And CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox).Z_Val_Required Then
                         CType(pForm.Controls.Item(x).Controls.Item(x1), swTextBox).muestraRequired()
                         hasError = True
@@ -1177,8 +1178,8 @@ Public Class swTextBox
                         End If
                     End If
                 End If
-                For x2 As Integer = 0 To pForm.Controls.Item(x).Controls.Item(x1).Controls.Count - 1
-                    If pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).GetType.ToString = "swTextBox.ValidText" Then
+                For x2 As Integer = pForm.Controls.Item(x).Controls.Item(x1).Controls.Count - 1 To 0 Step -1
+                    If TypeOf pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2) Is swTextBox Then
                         If CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox).Text = "" And CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox).Z_Val_Required Then
                             CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2), swTextBox).muestraRequired()
                             hasError = True
@@ -1195,8 +1196,8 @@ Public Class swTextBox
                             End If
                         End If
                     End If
-                    For x3 As Integer = 0 To pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Count - 1 'Probar con tres niveles de controles dentro de otros
-                        If pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3).GetType.ToString = "swTextBox.ValidText" Then
+                    For x3 As Integer = pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Count - 1 To 0 Step -1 'Probar con tres niveles de controles dentro de otros
+                        If TypeOf pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3) Is swTextBox Then
                             If CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox).Text = "" And CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox).Z_Val_Required Then
                                 CType(pForm.Controls.Item(x).Controls.Item(x1).Controls.Item(x2).Controls.Item(x3), swTextBox).muestraRequired()
                                 hasError = True
@@ -1254,7 +1255,7 @@ Public Class swTextBox
                         nombreExpr = "Zip code"
                 End Select
                 ' IsMatch succeeds on a match anywhere in the text unless the pattern is anchored;
-                ' of the built-in patterns only Email and Url start with "^".
+                ' of the built-in patterns only Email, Url and IP start with "^".
                 If Not System.Text.RegularExpressions.Regex.IsMatch(Me.Text, pattern) Then
                     If m_RegExPattern = RegularExpressionModes.Custom Then
                         erpShowError.SetError(Me, "The entered value does not have" & Chr(13) & "a valid format for the field.")
@@ -1272,6 +1273,13 @@ Public Class swTextBox
         Else
             erpShowError.SetError(Me, "")
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The box is on its form by the time its handle is made, before the form loads.
+    ''' </summary>
+    Private Sub eventHandleCreated_ValidText(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.HandleCreated
+        miForm = Me.FindForm()
     End Sub
 
     Private Sub eventLoad_ValidTextForm(ByVal sender As Object, ByVal e As System.EventArgs) Handles miForm.Load
@@ -1298,13 +1306,13 @@ Public Class swTextBox
                     "[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]" & _
                     "{2,4}|[0-9]{1,3})(\]?)$"
     ''' <summary>
-    ''' Four dot-separated values from 0 to 255. The trailing (?x) turns on whitespace-ignoring
-    ''' mode, so the final space is not matched.
+    ''' Four dot-separated values from 0 to 255, anchored at both ends. The trailing (?x) turns on
+    ''' whitespace-ignoring mode, so the final space is not matched.
     ''' </summary>
-    Private IP As String = "(?<First>[01]?\d\d?|2[0-4]\d|25[0-5])\.(?<Second>" & _
+    Private IP As String = "^(?<First>[01]?\d\d?|2[0-4]\d|25[0-5])\.(?<Second>" & _
                 "[01]?\d\d?|2[0-4]\d|25[0-5])\.(?<Third>[01]?\d\d?|" & _
                 "2[0-4]\d|25[0-5])\.(?<Fourth>[01]?\d\d?|2[0-4]\d" & _
-                "|25[0-5])(?x) "
+                "|25[0-5])$(?x) "
 
     ''' <summary>
     ''' Requires a scheme, "://", a host, an optional port and then a "/".
