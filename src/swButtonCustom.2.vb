@@ -40,8 +40,7 @@ Public Class swButtonCustom
 
     Protected Overrides ReadOnly Property DefaultSize() As System.Drawing.Size
         Get
-            Dim mySize As New Size(128, 64)
-            Return mySize
+            Return New Size(128, 64)
         End Get
     End Property
 

@@ -36,8 +36,7 @@ Public Class swButtonCustom
     ''' </summary>
     Protected Overrides ReadOnly Property DefaultSize() As Size
         Get
-            Dim X As New Size(128, 64)
-            Return X
+            Return New Size(128, 64)
         End Get
     End Property
 End Class

@@ -17,8 +17,7 @@ Public Class swButtonGeneric
 
     Protected Overrides ReadOnly Property DefaultSize() As System.Drawing.Size
         Get
-            Dim mySize As New Size(64, 64)
-            Return mySize
+            Return New Size(64, 64)
         End Get
     End Property
 End Class

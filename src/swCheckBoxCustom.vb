@@ -152,8 +152,7 @@ Public Class swCheckBoxCustom
     ''' </summary>
     Protected Overrides ReadOnly Property DefaultSize() As System.Drawing.Size
         Get
-            Dim defaultSize_Renamed As New Size(128, 64)
-            Return defaultSize_Renamed
+            Return New Size(128, 64)
         End Get
     End Property
 

@@ -71,7 +71,6 @@ Public Class swTabControl
         ' Widens the text area by 2 on each side. For example, bounds at X 10 and 60 wide
         ' become X 8 and 64 wide.
         strct.Inflate(2, 0)
-        strct = New Rectangle(strct.X, strct.Y, strct.Width, strct.Height)
         e.Graphics.DrawString(theTitle, fnt, fntbr, strct, sf)
 
         sf.Dispose()
