@@ -405,11 +405,11 @@ Public Class swRadioButton
     Private Sub swRadioButton_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
 
         If ZMyContextMenu.MenuItems.Count = 0 Then
-            Dim pp1 As New Point(e.X, e.Y)
-            Dim pp2 As Point = Me.PointToScreen(pp1)
-            Dim p As Point = Me.PointToClient(pp2)
+            Dim mousePoint As New Point(e.X, e.Y)
+            Dim screenPoint As Point = Me.PointToScreen(mousePoint)
+            Dim clientPoint As Point = Me.PointToClient(screenPoint)
 
-            ZMyContextMenu.Show(Me, p)
+            ZMyContextMenu.Show(Me, clientPoint)
 
         End If
 

@@ -416,15 +416,15 @@ Public Class swTextBox
     End Sub
 
     ''' <summary>
-    ''' Screen-part and spell-checked boxes get menu A unless the spell checker already showed its
-    ''' menu. Other boxes get the editing-only menu B.
+    ''' Screen-part and spell-checked boxes get the screen-part menu unless the spell checker already
+    ''' showed its menu. Other boxes get the editing-only menu.
     ''' </summary>
     Private Sub swTextBox_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseUp
         If intScreenPartId <> 0 Or bEnableSpellChecking Then
 
             If e.Button = MouseButtons.Right Then
                 If usingSpellcheckerContextMenu = False Then
-                    CustomContextMenuA()
+                    BuildScreenPartMenu()
                     Dim myPoint As Point = New Point(e.X, e.Y)
                     Dim myScreenPoint As Point = Me.PointToScreen(myPoint)
                     ' Converting to screen and back gives (e.X, e.Y) again, and Show takes
@@ -436,7 +436,7 @@ Public Class swTextBox
                 End If
             End If
         ElseIf e.Button = MouseButtons.Right Then
-            CustomContextMenuB()
+            BuildEditingMenu()
             Dim myPoint As Point = New Point(e.X, e.Y)
             Dim myScreenPoint As Point = Me.PointToScreen(myPoint)
             Dim myClientPoint As Point = Me.PointToClient(myScreenPoint)
@@ -447,7 +447,7 @@ Public Class swTextBox
     ''' Rebuilt on every right click. Also registers this box as the phrase target when
     ''' bSetWorxPhraseSender is True.
     ''' </summary>
-    Private Sub CustomContextMenuA()
+    Private Sub BuildScreenPartMenu()
         If bSetWorxPhraseSender Then globals.swglobals.gWorxPhraseSender = Me
         MyContextMenu.Items.Clear()
 
@@ -468,7 +468,7 @@ Public Class swTextBox
         End If
     End Sub
 
-    Private Sub CustomContextMenuB()
+    Private Sub BuildEditingMenu()
         MyContextMenu.Items.Clear()
 
         If MyContextMenu.Items.Count = 0 Then
@@ -820,7 +820,7 @@ Public Class swTextBox
                 If firstTime Then
                     ' Only digits, '.' and ',' are accepted, with no minus sign. Only the
                     ' characters are checked, so "1.2.3" passes.
-                    Dim ValCharacters As String = "1234567890" & ".,"
+                    Dim ValCharacters As String = NUMBERS & ".,"
                     ValidCharacters = False
 
                     If Not Me.Text = "" Then
@@ -1039,17 +1039,17 @@ Public Class swTextBox
                                         ' inserted and keeps the length fixed. In the example
                                         ' maskText becomes "15-7_" and the caret moves to 4.
                                         If validCharBool Then
-                                            Dim maskText1 As String = ""
+                                            Dim newMaskText As String = ""
                                             For i As Integer = 0 To maskString.Length - 1
                                                 If i = currentSelection Then
-                                                    maskText1 &= Character
+                                                    newMaskText &= Character
                                                 Else
                                                     If i < maskText.Length Then
-                                                        maskText1 &= maskText(i)
+                                                        newMaskText &= maskText(i)
                                                     End If
                                                 End If
                                             Next
-                                            maskText = maskText1
+                                            maskText = newMaskText
                                             maskBool = True
                                             Me.Text = maskText
                                             Me.Select(currentSelection + 1, 0)
