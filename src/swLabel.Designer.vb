@@ -4,6 +4,7 @@ Partial Class swLabel
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
+    'Control overrides dispose to clean up the component list.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             If Not (components Is Nothing) Then
@@ -17,5 +18,8 @@ Partial Class swLabel
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        '
+        'swLabel
+        '
     End Sub
 End Class

@@ -1,5 +1,9 @@
 Imports Melralin.Solutions.Globals
 
+''' <summary>
+''' Label with a transparent background and middle-left text. The transparent style is set before
+''' BackColor for the same reason as in swRadioButton.
+''' </summary>
 Public Class swLabel
     Public intControlId As Integer
 
