@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The jobs that run through swGlobals, PhraseSubstituter and dbHelper.
+''' What the controls do through swGlobals, PhraseSubstituter and dbHelper.
 ''' </summary>
 Public Class HostPartsTests
     Inherits ControlTest
