@@ -19,8 +19,8 @@ Module Program
         patient.Rows.Add(DBNull.Value, DBNull.Value, "G", DBNull.Value, DBNull.Value, DBNull.Value)
 
         Dim form As New Form With {.Text = "swWindowControls example", .ClientSize = New Size(260, 270)}
-        Dim name1 As New swTextBox With {.Z_Val_Required = True, .Z_Val_ShowErrorIcon = True, .Z_Val_FieldReference = "Name", .Location = New Point(12, 12)}
-        name1.DataBindings.Add("Text", patient, "Name")
+        Dim nameBox As New swTextBox With {.Z_Val_Required = True, .Z_Val_ShowErrorIcon = True, .Z_Val_FieldReference = "Name", .Location = New Point(12, 12)}
+        nameBox.DataBindings.Add("Text", patient, "Name")
         Dim phone As New swTextBox With {.Z_Val_MaskEdit = "(###) ###-####", .Location = New Point(12, 42)}
         phone.DataBindings.Add("Text", patient, "Phone")
         Dim colour As New swComboBox With {.ZComboBoxId = 1, .Location = New Point(12, 72)}
@@ -51,7 +51,7 @@ Module Program
                                       End If
                                   End Sub
 
-        form.Controls.AddRange({name1, phone, colour, smoker, female, male, visit, save})
+        form.Controls.AddRange({nameBox, phone, colour, smoker, female, male, visit, save})
         ' The colour list is loaded before its value is bound, so that the row's code is found.
         colour.LoadComboBox()
         colour.DataBindings.Add("SelectedValue", patient, "Colour")
