@@ -55,8 +55,6 @@ Public Class swTabControl
 
         Dim tabPage As TabPage = Me.TabPages(e.Index)
         Dim tabBounds As Rectangle = Me.GetTabRect(e.Index)
-        Dim CrookedRedBrush As New SolidBrush(Color.Red)
-        Dim imgBrush As New SolidBrush(Color.White)
         Dim stringFormat As New StringFormat()
         stringFormat.Alignment = StringAlignment.Center
         stringFormat.LineAlignment = StringAlignment.Center
@@ -95,8 +93,6 @@ Public Class swTabControl
         stringFormat.Dispose()
         myBrush.Dispose()
         txtBrush.Dispose()
-        CrookedRedBrush.Dispose()
-        imgBrush.Dispose()
 
     End Sub
 

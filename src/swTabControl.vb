@@ -41,8 +41,6 @@ Public Class swTabControl
         Dim rct As Rectangle = GetTabRect(e.Index)
         Dim fnt As Font
         Dim fntbr As Brush
-        Dim brgrad As New SolidBrush(Color.Red)
-        Dim brfont As New SolidBrush(Color.White)
         Dim sf As New StringFormat
         sf.Alignment = StringAlignment.Center
         sf.LineAlignment = StringAlignment.Center
@@ -76,8 +74,6 @@ Public Class swTabControl
         sf.Dispose()
         gradbr.Dispose()
         fntbr.Dispose()
-        brgrad.Dispose()
-        brfont.Dispose()
     End Sub
     Public Sub CheckPagesForValues()
         ' ReDim clears every flag to False, so pages that no longer have data lose their tint.
